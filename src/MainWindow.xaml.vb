@@ -119,6 +119,7 @@ Public Class MainWindow
 				' CollectTitles re-enables them.
 				m_CastList.Clear()
 				m_CrewList.Clear()
+				m_Doc = Nothing
 				If m_DataTable IsNot Nothing Then
 					m_DataTable.Clear()
 				End If
@@ -334,13 +335,14 @@ Public Class MainWindow
 
 	Private Sub grdDodgy_ContextMenuOpening(sender As Object, e As ContextMenuEventArgs) Handles grdDodgy.ContextMenuOpening
 		Try
-			' Starts disabled so the Fix it entry stays off when no row is selected.
+			' Starts disabled so the Fix it entry stays off when no row is selected or the
+			' document of the opened file is not loaded yet.
 			cmnuFix.IsEnabled = False
 			Dim rView As System.Data.DataRowView = CType(grdDodgy.SelectedItem, System.Data.DataRowView)
 			If rView IsNot Nothing Then
 				' The Boolean column is read back as "True" or "False" text before converting.
 				Dim Fixable As Boolean = CBool(CStr(rView.Row("Fixable")))
-				cmnuFix.IsEnabled = Fixable
+				cmnuFix.IsEnabled = Fixable AndAlso m_Doc IsNot Nothing
 			End If
 		Catch ex As Exception
 			clsError.ShowError(ex)
