@@ -145,7 +145,7 @@ Public Class MainWindow
 
 	Private Sub objData_ProgressChanged(sender As Object, e As ProgressChangedEventArgs)
 		mnuShowProcessing.Header = String.Format("Processing {0}%", e.ProgressPercentage)
-		pbarLoad.Value = CDbl(e.ProgressPercentage)
+		pbarLoad.Value = e.ProgressPercentage
 	End Sub
 
 
@@ -340,8 +340,7 @@ Public Class MainWindow
 			cmnuFix.IsEnabled = False
 			Dim rView As System.Data.DataRowView = CType(grdDodgy.SelectedItem, System.Data.DataRowView)
 			If rView IsNot Nothing Then
-				' The Boolean column is read back as "True" or "False" text before converting.
-				Dim Fixable As Boolean = CBool(CStr(rView.Row("Fixable")))
+				Dim Fixable As Boolean = CBool(rView.Row("Fixable"))
 				cmnuFix.IsEnabled = Fixable AndAlso m_Doc IsNot Nothing
 			End If
 		Catch ex As Exception
