@@ -306,8 +306,7 @@ Public Class MainWindow
 		Try
 			' The caller lowercases the name first, so only the lowercase letter range needs to be
 			' accepted.
-			Dim tmp() As Char = name.ToCharArray()
-			For Each ch In tmp
+			For Each ch In name.ToCharArray()
 				Select Case Asc(ch)
 					Case 32 ' space
 					Case 34 ' "
