@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jolie Settings and the Select job; one class, since every test changes clsSettings.
+''' Jolie Settings and selecting a title; one class, since every test changes clsSettings.
 ''' </summary>
 Public Class clsJolieTests
 

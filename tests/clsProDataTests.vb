@@ -1,5 +1,5 @@
 ''' <summary>
-''' The Open job: ProData reads an exported collection on its worker.
+''' Opening a collection: ProData reads an exported collection on its worker.
 ''' </summary>
 Public Class clsProDataTests
 
